@@ -58,11 +58,11 @@ Public Class Form1
             x = dt.Rows(i).Item("longitude")
             y = dt.Rows(i).Item("latitude")
             ' 1 degree = 60 nautical miles = 60*1852 = 111120 meters
-            dt.Rows(i).Item("x") = (x - meanE) * 1519.319352
+            dt.Rows(i).Item("x") = (x - meanE) * 60 * 1519.319352
             ' The y axis is flipped (mean minus latitude) so that north points up on the screen.
             ' Both axes are measured from the centre of the bounding box. For example, a point
-            ' 0.001 degrees east of centre gets x ≈ 1.519 m.
-            dt.Rows(i).Item("y") = (meanN - y) * 1854.38805
+            ' 0.001 degrees east of centre gets x ≈ 91.16 m.
+            dt.Rows(i).Item("y") = (meanN - y) * 60 * 1854.38805
         Next
 
         maxE = dt.Compute("max(x)", Nothing)
@@ -137,21 +137,24 @@ Public Class Form1
             da = New System.Data.Odbc.OdbcDataAdapter(selectSQL, con)
             dt = New System.Data.DataTable()
             da.Fill(dt)
-            ' The x and y columns hold metre values that are rewritten on every redraw. They are
-            ' added before the column checks, so they exist even when loading stops early.
+            ' The x and y columns hold metre values that are rewritten on every redraw. A file that
+            ' is turned away has its rows cleared, so a later resize or Grid change draws nothing.
             If Not dt.Columns.Contains("x") Then
                 dt.Columns.Add("x", GetType(Double))
                 dt.Columns.Add("y", GetType(Double))
             End If
             If Not dt.Columns.Contains("point") Then
+                dt.Clear()
                 MsgBox("file format error, file does not contains 'point'", MsgBoxStyle.Critical)
                 Exit Sub
             End If
             If Not dt.Columns.Contains("latitude") Then
+                dt.Clear()
                 MsgBox("file format error, file does not contains 'latitude'", MsgBoxStyle.Critical)
                 Exit Sub
             End If
             If Not dt.Columns.Contains("longitude") Then
+                dt.Clear()
                 MsgBox("file format error, file does not contains 'longitude'", MsgBoxStyle.Critical)
                 Exit Sub
             End If

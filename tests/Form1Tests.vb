@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
@@ -119,12 +120,24 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub PointsAreMetresFromTheCentre()
+        Dim form = OpenForm()
+        Load(form, CsvFile(Points))
+        Dim rows = CType(Member(form, "dt"), DataTable).Rows
+        ' 0.004 degrees of longitude at 35 degrees north, and 0.0005 degrees of latitude.
+        Assert.Equal(364.64, rows(1)("x") - rows(0)("x"), 2)
+        Assert.Equal(55.63, rows(0)("y") - rows(2)("y"), 2)
+        form.Close()
+    End Sub
+
+    <Fact>
     Public Sub RejectedFilesGiveTheirMessageAndNoNewPlot()
         Dim form = OpenForm()
         Load(form, CsvFile(Points))
         Dim image = Plot(form)
         Assert.Equal("file format error, file does not contains 'latitude'",
                      Load(form, CsvFile("point,lat,longitude", "1,35,139", "2,35.1,139.1", "3,35.2,139.3")))
+        form.Size = New Size(500, 400)
         Assert.Equal("cannot fill data table, maybe filename error", Load(form, CsvFile(Points) & ".missing"))
         Assert.Equal("cannot fill data table, maybe filename error", Load(form, Path.Combine(Path.GetTempPath(), "a]b.csv")))
         Assert.Same(image, Plot(form))
