@@ -76,13 +76,13 @@ SQLRETURN SQL_API SQLDriverConnect(SQLHDBC dbc, SQLHWND window, SQLCHAR *in, SQL
     Connection *c = dbc;
     char text[4096];
     snprintf(text, sizeof text, "%.*s", inLength == SQL_NTS ? (int)strlen((char *)in) : inLength, in);
-    for (char *p = text; p; p = strchr(p, ';') ? strchr(p, ';') + 1 : NULL) {
-        if (strncasecmp(p, "dbq=", 4) == 0) {
-            snprintf(c->folder, sizeof c->folder, "%.*s", (int)strcspn(p + 4, ";"), p + 4);
-        }
-    }
     if (out) {
         putString(text, out, outSize, outLength);
+    }
+    for (char *p = strtok(text, ";"); p; p = strtok(NULL, ";")) {
+        if (strncasecmp(p, "dbq=", 4) == 0) {
+            snprintf(c->folder, sizeof c->folder, "%s", p + 4);
+        }
     }
     return SQL_SUCCESS;
 }
@@ -229,20 +229,24 @@ SQLRETURN SQL_API SQLGetData(SQLHSTMT stmt, SQLUSMALLINT column, SQLSMALLINT typ
     }
     /* Text goes out as bytes or, for SQL_C_WCHAR, as UTF-16 read from UTF-8, in as many calls as
      * the buffer needs. */
-    size_t count = strlen(value), unit = type == SQL_C_WCHAR ? sizeof(SQLWCHAR) : 1;
-    SQLWCHAR *wide = malloc((count + 1) * sizeof(SQLWCHAR));
-    if (unit > 1) count = 0;
-    for (unsigned char *u = (unsigned char *)value; unit > 1 && *u; u++) {
-        int more = *u >= 0xF0 ? 3 : *u >= 0xE0 ? 2 : *u >= 0xC0 ? 1 : 0;
-        unsigned long code = *u & (0x7F >> more);
-        for (; more > 0 && (u[1] & 0xC0) == 0x80; more--) code = code << 6 | (*++u & 0x3F);
-        if (code > 0xFFFF) {
-            wide[count++] = 0xD800 + ((code - 0x10000) >> 10);
-            code = 0xDC00 + (code & 0x3FF);
+    size_t count = strlen(value), unit = 1;
+    const char *from = value;
+    SQLWCHAR *wide = NULL;
+    if (type == SQL_C_WCHAR) {
+        unit = sizeof(SQLWCHAR);
+        from = (char *)(wide = malloc((count + 1) * sizeof(SQLWCHAR)));
+        count = 0;
+        for (unsigned char *u = (unsigned char *)value; *u; u++) {
+            int more = *u >= 0xF0 ? 3 : *u >= 0xE0 ? 2 : *u >= 0xC0 ? 1 : 0;
+            unsigned long code = *u & (0x7F >> more);
+            for (; more > 0 && (u[1] & 0xC0) == 0x80; more--) code = code << 6 | (*++u & 0x3F);
+            if (code > 0xFFFF) {
+                wide[count++] = 0xD800 + ((code - 0x10000) >> 10);
+                code = 0xDC00 + (code & 0x3FF);
+            }
+            wide[count++] = code;
         }
-        wide[count++] = code;
     }
-    const char *from = unit == 1 ? value : (char *)wide;
     size_t left = count - s->offset, room = size > 0 ? size / unit - 1 : 0, taken = left < room ? left : room;
     SQLRETURN result = s->offset > 0 && left == 0 ? SQL_NO_DATA : taken < left ? SQL_SUCCESS_WITH_INFO : SQL_SUCCESS;
     if (size > 0) {

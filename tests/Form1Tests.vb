@@ -63,6 +63,11 @@ Public Class Form1Tests
         Return plot.GetPixel(x, y).ToArgb() = colour.ToArgb()
     End Function
 
+    ' The row of the dot's middle that touches the left margin, 40 px in.
+    Private Shared Function LeftMarginDotRow(image As Bitmap) As Integer
+        Return Enumerable.Range(0, image.Height).First(Function(row) IsColour(image, 40, row, Color.Red)) + 1
+    End Function
+
     <Fact>
     Public Sub StartShowsGridPresetAndChoices()
         Dim form = OpenForm()
@@ -88,7 +93,7 @@ Public Class Form1Tests
         Dim image = Plot(form)
         ' Points 1 and 2 touch the 40 px side margins at one height, below the middle; point 3
         ' sits in the middle, as far above it.
-        Dim y = Enumerable.Range(0, image.Height).First(Function(row) IsColour(image, 40, row, Color.Red)) + 1
+        Dim y = LeftMarginDotRow(image)
         Assert.True(y > image.Height \ 2)
         Assert.True(IsColour(image, image.Width - 40, y, Color.Red))
         Assert.True(IsColour(image, image.Width \ 2, image.Height - y, Color.Red))
@@ -114,8 +119,7 @@ Public Class Form1Tests
         Application.DoEvents()
         Dim box As PictureBox = Member(form, "PictureBox1")
         Assert.Equal(box.Size, box.Image.Size)
-        Assert.True(IsColour(box.Image, box.Width - 40, Enumerable.Range(0, box.Height).First(
-            Function(row) IsColour(box.Image, 40, row, Color.Red)) + 1, Color.Red))
+        Assert.True(IsColour(box.Image, box.Width - 40, LeftMarginDotRow(box.Image), Color.Red))
         form.Close()
     End Sub
 
