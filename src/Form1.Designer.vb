@@ -82,7 +82,7 @@ Partial Class Form1
         'OpenFileDialog1
         '
         Me.OpenFileDialog1.FileName = """"""
-        Me.OpenFileDialog1.Filter = """テキスト ファイル|*.csv|すべてのファイル|*.*"""
+        Me.OpenFileDialog1.Filter = "テキスト ファイル|*.csv|すべてのファイル|*.*"
         Me.OpenFileDialog1.InitialDirectory = "c:\"
         Me.OpenFileDialog1.Title = "Select CSV file"
         '

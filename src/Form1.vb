@@ -33,8 +33,9 @@ Public Class Form1
         ' Text that is not an unsigned whole number throws here.
         grid = UInteger.Parse(ComboBoxGrid.Text)
 
-        ' A minimised window gives a zero-size box, and Bitmap rejects a zero width or height.
-        If PictureBox1.Width <= 0 OrElse PictureBox1.Height <= 0 Then
+        ' A minimised window gives a zero-size box, and Bitmap rejects a zero width or height. A
+        ' grid of 0 would never end the grid-line loops, and a table without rows has no extent.
+        If grid = 0 OrElse count = 0 OrElse PictureBox1.Width <= 0 OrElse PictureBox1.Height <= 0 Then
             Exit Sub
         End If
 
@@ -80,7 +81,11 @@ Public Class Form1
         ' The axis that runs out of room sets the scale. For example, a 784x536 box less the
         ' margins leaves 704x456, a ratio of 1.54. Data 100 m by 50 m has a ratio of 2, so the
         ' scale is 704/100 = 7.04 px per metre.
-        If ratio > ratio2 Then
+        If gx = 0 AndAlso gy = 0 Then
+            ' A single point, or points that all lie on one spot, has no extent to fit. It is drawn
+            ' in the middle at 1 px per metre.
+            plotScale = 1
+        ElseIf ratio > ratio2 Then
             plotScale = (PictureBox1.Size.Height - bgY) / gy
         Else
             plotScale = (PictureBox1.Size.Width - bgX) / gx
@@ -113,7 +118,11 @@ Public Class Form1
         Next
         labelFont.Dispose()
         fig.Dispose()
+        Dim oldImage As Image = Me.PictureBox1.Image
         Me.PictureBox1.Image = bmp
+        If oldImage IsNot Nothing Then
+            oldImage.Dispose()
+        End If
     End Sub
 
     Private Sub TablePlot()

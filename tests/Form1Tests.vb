@@ -2,6 +2,7 @@ Imports System.Data
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
+Imports System.Threading.Tasks
 Imports System.Windows.Forms
 Imports Xunit
 
@@ -97,6 +98,9 @@ Public Class Form1Tests
         Assert.True(y > image.Height \ 2)
         Assert.True(IsColour(image, image.Width - 40, y, Color.Red))
         Assert.True(IsColour(image, image.Width \ 2, image.Height - y, Color.Red))
+        ' A single point has no extent to fit and sits in the middle.
+        Assert.Null(Load(form, CsvFile("point,latitude,longitude", "1,35.6812,139.7671")))
+        Assert.True(IsColour(Plot(form), Plot(form).Width \ 2, Plot(form).Height \ 2, Color.Red))
         form.Close()
     End Sub
 
@@ -108,6 +112,9 @@ Public Class Form1Tests
         CType(Member(form, "ComboBoxGrid"), ComboBox).SelectedItem = "50"
         Assert.True(IsColour(Plot(form), 50, 33, Color.LightGray))
         Assert.False(IsColour(Plot(form), 20, 33, Color.LightGray))
+        ' Loading a file while the grid reads 0 returns, and does not hang.
+        CType(Member(form, "ComboBoxGrid"), ComboBox).Text = "0"
+        Assert.True(Task.Run(Sub() Load(form, CsvFile(Points))).Wait(5000))
         form.Close()
     End Sub
 
@@ -142,6 +149,8 @@ Public Class Form1Tests
         Assert.Equal("file format error, file does not contains 'latitude'",
                      Load(form, CsvFile("point,lat,longitude", "1,35,139", "2,35.1,139.1", "3,35.2,139.3")))
         form.Size = New Size(500, 400)
+        Assert.Equal("file format error, file does not contains 'longitude'", Load(form, CsvFile("point,latitude", "1,35")))
+        form.Size = New Size(600, 450)
         Assert.Equal("cannot fill data table, maybe filename error", Load(form, CsvFile(Points) & ".missing"))
         Assert.Equal("cannot fill data table, maybe filename error", Load(form, Path.Combine(Path.GetTempPath(), "a]b.csv")))
         Assert.Same(image, Plot(form))
